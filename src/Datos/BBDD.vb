@@ -1,0 +1,68 @@
+Imports System.Configuration
+Imports System.Runtime.Serialization
+Imports System.Text.Json
+
+Namespace norbeno.Datos
+<Serializable()>
+<System.Runtime.Serialization.DataContract(IsReference:=True)>
+Public Class BBDD
+
+    ''' <summary>
+    ''' Toma las bases de datos definidas en la configuración del ensamblado y toma la espeficada, almacena en unos nuevos objetos todos los datos necesarios y los devuelve en 
+    ''' un texto JSON
+    ''' </summary>
+    ''' <returns>Devuelve un texto JSON con los datos de conexión de la bbdd especificada</returns>
+    Public Shared Function ObtieneJSONBD(idBD As String, idUsuarioBD As String, idServidor As String, tipo As Enumeraciones.TipoBD) As String
+        ' Configuration keys are built from the ids. For idBD "X", idUsuarioBD "U" and idServidor
+        ' "1", they are "U", "XEsquema", "XPassU" and "XServ1".
+        Dim BD As New BBDD()
+        With BD
+            .Usuario = ConfigurationManager.AppSettings(idUsuarioBD)
+            ' A missing key yields Nothing, which VB compares equal to "", so it also throws. Only
+            ' the user is checked; other missing keys serialize as null.
+            If .Usuario = "" Then
+                Throw New Exception("Usuario bd " & idUsuarioBD & " no encontrado en la configuracion")
+            End If
+            .DataBase = ConfigurationManager.AppSettings(idBD & "Esquema")
+            .Password = ConfigurationManager.AppSettings(idBD & "Pass" & idUsuarioBD)
+            .Servidor = ConfigurationManager.AppSettings(idBD & "Serv" & idServidor)
+            .Tipo = tipo
+        End With
+        'convertir a JSON
+        Dim strBD As String = JsonSerializer.Serialize(BD, New JsonSerializerOptions() With {.IncludeFields = True})
+        Return strBD
+    End Function
+
+    Public Property Tipo As Enumeraciones.TipoBD
+    Public Property Servidor As String
+    Public Property DataBase As String
+    Public Property Puerto As Integer
+    Public Property Usuario As String
+    Public Property Password As String
+    Public Property Fichero As String
+    ''' <summary>
+    ''' Tiempo de espera de la conexión o ejecución de consultas 5 Minutos por defecto
+    ''' </summary>
+    ''' <returns></returns>
+    Public Property SegundosTimeout As Integer = 300
+
+    ''' <summary>
+    ''' Utilizar un pool de conexiones
+    ''' </summary>
+    Public Property Pooling As Boolean
+
+    Public Property SSL As Boolean
+
+    ''' <summary>
+    ''' Si SSL en True se puede especificar un certificado para la conexión
+    ''' </summary>
+    Public Property FicheroCertificado As String
+    ''' <summary>
+    ''' Permite indicar el password para el certificado cliente si este requiere contraseña para su acceso
+    ''' </summary>
+    ''' <returns></returns>
+    Public Property PasswordCertificado As String
+    Public Property id As String
+
+End Class
+End Namespace
