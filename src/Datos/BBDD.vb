@@ -64,5 +64,51 @@ Public Class BBDD
     Public Property PasswordCertificado As String
     Public Property id As String
 
+    Public Shared Function GeneraConnectionStringMySQL(Servidor As String, Esquema As String, Usuario As String, Password As String, Puerto As Integer, SegundosTimeout As Integer) As String
+        Dim csb As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder With {
+            .Server = Servidor, .Database = Esquema, .UserID = Usuario, .Password = Password, .Port = Puerto,
+            .ConnectionTimeout = SegundosTimeout, .DefaultCommandTimeout = SegundosTimeout}
+        Return csb.ConnectionString
+    End Function
+
+    ''' <summary>
+    ''' Runs the SQL with each value bound in order to its positional "?".
+    ''' </summary>
+    Public Shared Function ObtieneTablaMysql(Conexion As MySql.Data.MySqlClient.MySqlConnection, Sql As String, ParamArray Valores() As Object) As DataTable
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand(Sql, Conexion)
+            For Each Valor As Object In Valores
+                cmd.Parameters.Add(New MySql.Data.MySqlClient.MySqlParameter() With {.Value = Valor})
+            Next
+            Dim dt As New DataTable
+            Using da As New MySql.Data.MySqlClient.MySqlDataAdapter(cmd)
+                da.Fill(dt)
+            End Using
+            Return dt
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The first row of the result, or Nothing when there is none.
+    ''' </summary>
+    Public Shared Function ObtienePrimeraFilaMysql(Conexion As MySql.Data.MySqlClient.MySqlConnection, Sql As String, ParamArray Valores() As Object) As DataRow
+        Dim dt As DataTable = ObtieneTablaMysql(Conexion, Sql, Valores)
+        If dt.Rows.Count = 0 Then Return Nothing
+        Return dt.Rows(0)
+    End Function
+
+    Public Shared Function ConectarTsl5EntityMySQL(Servidor As String, Esquema As String, Puerto As Integer, Usuario As String, Password As String, Modelo As String) As tsl5Model.tsl5Entities
+        Return New tsl5Model.tsl5Entities(New MySql.Data.MySqlClient.MySqlConnection(GeneraConnectionStringMySQL(Servidor, Esquema, Usuario, Password, Puerto, 60)))
+    End Function
+
+    Public Shared Function ConectarTsl5EntitySQLServer(Servidor As String, Esquema As String, Usuario As String, Password As String, Modelo As String) As tsl5Model.tsl5Entities
+        Dim csb As New SqlClient.SqlConnectionStringBuilder With {.DataSource = Servidor, .InitialCatalog = Esquema, .UserID = Usuario, .Password = Password}
+        Return New tsl5Model.tsl5Entities(New SqlClient.SqlConnection(csb.ConnectionString))
+    End Function
+
+    Public Shared Function ConectarTsl5EntityLocalDB(Servidor As String, Fichero As String, Esquema As String, Modelo As String) As tsl5Model.tsl5Entities
+        Dim csb As New SqlClient.SqlConnectionStringBuilder With {.DataSource = Servidor, .AttachDBFilename = Fichero, .InitialCatalog = Esquema, .IntegratedSecurity = True}
+        Return New tsl5Model.tsl5Entities(New SqlClient.SqlConnection(csb.ConnectionString))
+    End Function
+
 End Class
 End Namespace

@@ -273,6 +273,7 @@ Namespace norbeno.Extensiones
         ''' <param name="Cadena"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
+        <Runtime.CompilerServices.Extension()>
         Function NothingAVacio(Cadena As String) As String
             ' Returns "" for Nothing so callers can use Trim and other members without a null
             ' check.

@@ -8,7 +8,7 @@ Public Class Utilidades
                                    FicheroDestino As String,
                                    ServidorFTP As ServidorFTP)
         Try
-            Dim GestorFTP As New Ftp
+            Dim GestorFTP As New Dart.PowerTCP.SecureFtp.Ftp
             With GestorFTP
                 .Server = ServidorFTP.Servidor
                 .ServerPort = ServidorFTP.Puerto

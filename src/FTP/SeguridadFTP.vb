@@ -1,0 +1,5 @@
+Namespace norbeno.FTP
+    Public Enum SeguridadFTP
+        Ninguna
+    End Enum
+End Namespace

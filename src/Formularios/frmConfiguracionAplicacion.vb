@@ -1,0 +1,4 @@
+Namespace norbeno
+    Public Class frmConfiguracionAplicacion
+    End Class
+End Namespace

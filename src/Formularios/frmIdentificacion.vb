@@ -1,0 +1,4 @@
+Namespace norbeno
+    Public Class frmIdentificacion
+    End Class
+End Namespace
