@@ -589,9 +589,9 @@ Namespace norbeno.Extensiones
                 End If
 
 
-                If Fecha.Length > 16 AndAlso Fecha.Substring(11, 1) = "/" Then  ' Formato dd/MM/yyyy HH:mm[:ss]
+                If Fecha.Length >= 16 AndAlso Fecha.Substring(2, 1) = "/" Then  ' Formato dd/MM/yyyy HH:mm[:ss]
                     Dim NewFecha As DateTime = FechaStringADate(Fecha.Substring(0, 11), True)
-                    Dim Horas() As String = Fecha.Substring(12).Split(":")
+                    Dim Horas() As String = Fecha.Substring(11).Split(":")
                     Dim DHoras As Integer = Horas(0)
                     Dim DMinutos As Integer = Horas(1)
                     Dim DSegundos As Integer = 0
