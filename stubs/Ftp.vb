@@ -59,7 +59,9 @@ Namespace Dart.PowerTCP.SecureFtp
 
         Public Sub Rename(NombreActual As String, NombreNuevo As String)
             Dim peticion As FtpWebRequest = CreaPeticion(NombreActual, WebRequestMethods.Ftp.Rename)
-            peticion.RenameTo = NombreNuevo
+            ' FtpWebRequest reads the new name from the old one's folder; both names are given from
+            ' the login folder.
+            peticion.RenameTo = String.Concat(Enumerable.Repeat("../", NombreActual.Split("/"c).Length - 1)) & NombreNuevo
             Using respuesta As FtpWebResponse = peticion.GetResponse()
             End Using
         End Sub
