@@ -2,6 +2,9 @@ Imports MySql.Data.MySqlClient
 Imports norbeno
 Imports norbeno.Datos
 
+' The tests share one database, the machine's temporary folder and Windows Forms: one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The tests' own database on the MariaDB of this machine (127.0.0.1, user norbeno, created by
 ''' .ci/run), built once from src/Datos/esquema.sql with the rows below, and the server's

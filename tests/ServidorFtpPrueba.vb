@@ -20,7 +20,7 @@ Public Class ServidorFtpPrueba
         Dim Raiz As String = norbeno.Utilidades.ObtieneDirectorioAleatorio()
         Carpeta = Path.Combine(Raiz, "subida")
         Directory.CreateDirectory(Carpeta)
-        Process.Start("chmod", "755 " & Raiz & " " & Path.GetDirectoryName(Raiz)).WaitForExit()
+        Process.Start("chmod", "755 " & Raiz).WaitForExit()
         Process.Start("chmod", "777 " & Carpeta).WaitForExit()
         Directory.CreateDirectory("/var/run/vsftpd/empty")
         Dim Configuracion As String = Path.Combine(Path.GetDirectoryName(Raiz), Path.GetFileName(Raiz) & ".conf")
