@@ -72,6 +72,7 @@ Public Class PruebaCorreo
                 w.Write({137, 80, 78, 71}, 0, 4)
             End Using
         End Using
+        Dim Antes = Directory.GetDirectories(Path.GetTempPath())
         Using Servidor As New ServidorSmtpPrueba
             Funciones.EnviaCorreoCompruebaHTML("127.0.0.1", "yo@example.com", "ana@example.com", "Pagina", "Texto plano", {Zip}, {"pagina.html.zip"}, Puerto:=Servidor.Puerto)
             Funciones.EnviaCorreoCompruebaHTML("127.0.0.1", "yo@example.com", "ana@example.com", "Adjunto", "Texto plano", {Flujo("x")}, {"otro.zip"}, Puerto:=Servidor.Puerto)
@@ -83,7 +84,8 @@ Public Class PruebaCorreo
             Assert.Empty(Pagina.Adjuntos())
             Assert.Equal({"otro.zip"}, Servidor.Mensajes(1).Adjuntos())
         End Using
-        Assert.Empty(Directory.GetFiles(Path.GetTempPath(), "pagina_prueba.html", SearchOption.AllDirectories))
+        ' The folder the page was extracted to is gone.
+        Assert.Empty(Directory.GetDirectories(Path.GetTempPath()).Except(Antes).Where(Function(d) File.Exists(Path.Combine(d, "pagina_prueba.html"))))
     End Sub
 
     <Fact>
