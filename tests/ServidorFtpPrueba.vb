@@ -11,19 +11,21 @@ Public Class ServidorFtpPrueba
     Public ReadOnly Puerto As Integer
     Public ReadOnly Carpeta As String
     Private ReadOnly Proceso As Process
+    Private ReadOnly Raiz As String
+    Private ReadOnly Configuracion As String
 
     Public Sub New()
         Dim Libre As New TcpListener(IPAddress.Loopback, 0)
         Libre.Start()
         Puerto = CType(Libre.LocalEndpoint, IPEndPoint).Port
         Libre.Stop()
-        Dim Raiz As String = norbeno.Utilidades.ObtieneDirectorioAleatorio()
+        Raiz = norbeno.Utilidades.ObtieneDirectorioAleatorio()
         Carpeta = Path.Combine(Raiz, "subida")
         Directory.CreateDirectory(Carpeta)
         Process.Start("chmod", "755 " & Raiz).WaitForExit()
         Process.Start("chmod", "777 " & Carpeta).WaitForExit()
         Directory.CreateDirectory("/var/run/vsftpd/empty")
-        Dim Configuracion As String = Path.Combine(Path.GetDirectoryName(Raiz), Path.GetFileName(Raiz) & ".conf")
+        Configuracion = Path.Combine(Path.GetDirectoryName(Raiz), Path.GetFileName(Raiz) & ".conf")
         File.WriteAllText(Configuracion, String.Join(vbLf, {
             "listen=YES", "listen_address=127.0.0.1", "listen_port=" & Puerto, "background=NO",
             "anonymous_enable=YES", "no_anon_password=YES", "anon_root=" & Raiz, "local_enable=NO",
@@ -45,5 +47,7 @@ Public Class ServidorFtpPrueba
     Public Sub Dispose() Implements IDisposable.Dispose
         Proceso.Kill()
         Proceso.WaitForExit()
+        Directory.Delete(Raiz, True)
+        File.Delete(Configuracion)
     End Sub
 End Class
