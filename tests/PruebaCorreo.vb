@@ -19,19 +19,19 @@ Public Class PruebaCorreo
                                   Nothing, "ana@example.com;luis@example.com", "oculto@example.com", Puerto:=p, ResponderA:="resp@example.com")
             Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", "ana@example.com;luis@example.com", "Flujos", "Cuerpo dos",
                                   New IO.MemoryStream() {Flujo("b")}, {"b.txt"}, "cc@example.com", Puerto:=p)
-            Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", "ana@example.com", "Rutas", "Cuerpo tres", New List(Of String) From {Fichero, NoExiste}, Puerto:=p)
+            Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", "ana@example.com", "Rutas", "Cuerpo tres", New List(Of String) From {Fichero, NoExiste}, "cc1@example.com;cc2@example.com", Puerto:=p)
             Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", New List(Of String) From {"ana@example.com", "luis@example.com"}, "Lista destinatarios", "Cuerpo cuatro",
                                   New List(Of String) From {Fichero}, Puerto:=p)
-            Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", "ana@example.com", "ArrayList", "Cuerpo cinco", New ArrayList From {Fichero, NoExiste}, Puerto:=p)
-            Funciones.EnviaCorreoHtml("127.0.0.1", "yo@example.com", "ana@example.com", "Html", "<b>Cuerpo seis</b>", Nothing, Nothing, Puerto:=p, CuerpoenHTML:=True)
-            Funciones.EnviaCorreoVariosAdjuntos("127.0.0.1", "yo@example.com", "ana@example.com", "Varios", "Cuerpo siete", New List(Of FicheroAdjunto) From {
+            Funciones.EnviaCorreo("127.0.0.1", "yo@example.com", "ana@example.com", "Array" & Environment.NewLine & "List", "Cuerpo cinco", New ArrayList From {Fichero, NoExiste}, Puerto:=p)
+            Funciones.EnviaCorreoHtml("127.0.0.1", "yo@example.com", "ana@example.com;", "Html", "<b>Cuerpo seis</b>", Nothing, Nothing, Puerto:=p, CuerpoenHTML:=True)
+            Funciones.EnviaCorreoVariosAdjuntos("127.0.0.1", "yo@example.com", "ana@example.com", "Varios" & Environment.NewLine & "adjuntos", "Cuerpo siete", New List(Of FicheroAdjunto) From {
                 New FicheroAdjunto With {.Ruta = Fichero, .NombreFichero = "renombrado.txt"},
-                New FicheroAdjunto With {.Ruta = "", .NombreFichero = "bytes.txt", .Fichero = {65, 66}}}, Puerto:=p)
+                New FicheroAdjunto With {.Ruta = "", .NombreFichero = "bytes.txt", .Fichero = {65, 66}}}, "cc1@example.com;cc2@example.com", Puerto:=p)
             Funciones.EnviarCorreoElectrónico("127.0.0.1", "yo@example.com", "ana@example.com", "Diccionario", "Cuerpo ocho",
-                                              New Dictionary(Of String, IO.Stream) From {{"c.txt", Flujo("c")}}, puerto:=p)
+                                              New Dictionary(Of String, IO.Stream) From {{"c.txt", Flujo("c")}}, bcc:="b1@example.com;b2@example.com", puerto:=p)
 
             Dim m = Servidor.Mensajes
-            Assert.Equal({"Lista", "Flujos", "Rutas", "Lista destinatarios", "ArrayList", "Html", "Varios", "Diccionario"}, m.Select(Function(x) x.Cabecera("Subject")))
+            Assert.Equal({"Lista", "Flujos", "Rutas", "Lista destinatarios", "Array List", "Html", "Varios adjuntos", "Diccionario"}, m.Select(Function(x) x.Cabecera("Subject")))
             Assert.All(m, Sub(x) Assert.Equal("yo@example.com", x.Remitente))
             ' An empty To takes the CC addresses; BCC only reaches the envelope.
             Assert.Equal({"ana@example.com", "luis@example.com", "oculto@example.com"}, m(0).Destinatarios)
@@ -41,6 +41,13 @@ Public Class PruebaCorreo
             Assert.Contains("resp@example.com", m(0).Cabecera("Reply-To"))
             Assert.Equal({"ana@example.com", "luis@example.com", "cc@example.com"}, m(1).Destinatarios)
             Assert.Equal({"ana@example.com", "luis@example.com"}, m(3).Destinatarios)
+            ' Semicolon lists and empty entries, as every overload takes them.
+            Assert.Equal({"ana@example.com", "cc1@example.com", "cc2@example.com"}, m(2).Destinatarios)
+            Assert.Equal({"ana@example.com"}, m(5).Destinatarios)
+            Assert.Equal({"ana@example.com", "cc1@example.com", "cc2@example.com"}, m(6).Destinatarios)
+            Assert.Equal({"ana@example.com", "b1@example.com", "b2@example.com"}, m(7).Destinatarios)
+            ' Only TLS 1.2 is switched on for the process.
+            Assert.Equal(Net.SecurityProtocolType.Tls12, Net.ServicePointManager.SecurityProtocol)
             Assert.Equal({"a.txt"}, m(0).Adjuntos())
             Assert.Equal({"b.txt"}, m(1).Adjuntos())
             Assert.Equal({"informe.txt"}, m(2).Adjuntos())
@@ -112,6 +119,10 @@ Public Class PruebaCorreo
             Assert.Equal(Tokens(0), Tokens(1))
             Assert.NotEqual(Tokens(0), Tokens(2))
             Assert.Equal({"ana@example.com"}, Servidor.Mensajes(0).Destinatarios)
+            Assert.All(Servidor.Mensajes, Sub(x) Assert.Equal("XOAUTH2", x.Mecanismo))
+            CorreoOAuth2.EnviaCorreoOffice365("127.0.0.1", "cliente1", "inquilino", "secreto", "yo@example.com", "ana@example.com", "Copias", "Cuerpo",
+                                              Nothing, Nothing, "copia@example.com;;", "oculto@example.com;", Puerto:=Servidor.Puerto, UsarSSL:=False).GetAwaiter().GetResult()
+            Assert.Equal({"ana@example.com", "copia@example.com", "oculto@example.com"}, Servidor.Mensajes(3).Destinatarios)
             Dim Cerrado As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             Cerrado.Start()
             Dim PuertoCerrado = CType(Cerrado.LocalEndpoint, Net.IPEndPoint).Port

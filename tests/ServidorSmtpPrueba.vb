@@ -4,8 +4,8 @@ Imports System.Text
 Imports System.Threading
 
 ''' <summary>
-''' A small SMTP server on 127.0.0.1 for the mail tests: it offers AUTH PLAIN and LOGIN, keeps what
-''' each session sent (envelope, password, the message's text) and accepts everything.
+''' A small SMTP server on 127.0.0.1 for the mail tests: it offers AUTH PLAIN, LOGIN and XOAUTH2, keeps what
+''' each session sent (envelope, mechanism and password or token, the message's text) and accepts everything.
 ''' </summary>
 Public Class ServidorSmtpPrueba
     Implements IDisposable
@@ -13,6 +13,7 @@ Public Class ServidorSmtpPrueba
     Public Class Mensaje
         Public Remitente As String
         Public Destinatarios As New List(Of String)
+        Public Mecanismo As String
         Public Contraseña As String
         Public Datos As String
 
@@ -69,13 +70,14 @@ Public Class ServidorSmtpPrueba
     Private Sub Sesion(Lector As IO.StreamReader, Escritor As IO.StreamWriter)
         Dim Actual As New Mensaje
         Dim Contraseña As String = Nothing
+        Dim Mecanismo As String = Nothing
         Escritor.WriteLine("220 localhost")
         Do
             Dim Linea As String = Lector.ReadLine()
             If Linea Is Nothing Then Return
             Dim Orden As String = Linea.ToUpperInvariant()
             If Orden.StartsWith("EHLO") Then
-                Escritor.WriteLine("250-localhost" & vbCrLf & "250 AUTH PLAIN LOGIN")
+                Escritor.WriteLine("250-localhost" & vbCrLf & "250 AUTH PLAIN LOGIN XOAUTH2")
             ElseIf Orden.StartsWith("HELO") OrElse Orden.StartsWith("RSET") OrElse Orden.StartsWith("NOOP") Then
                 Escritor.WriteLine("250 OK")
             ElseIf Orden.StartsWith("AUTH PLAIN") Then
@@ -85,15 +87,22 @@ Public Class ServidorSmtpPrueba
                     Datos = Lector.ReadLine()
                 End If
                 Contraseña = Encoding.UTF8.GetString(Convert.FromBase64String(Datos)).Split(ChrW(0))(2)
+                Mecanismo = "PLAIN"
                 Escritor.WriteLine("235 OK")
             ElseIf Orden.StartsWith("AUTH LOGIN") Then
                 Escritor.WriteLine("334 VXNlcm5hbWU6")
                 Lector.ReadLine()
                 Escritor.WriteLine("334 UGFzc3dvcmQ6")
                 Contraseña = Encoding.UTF8.GetString(Convert.FromBase64String(Lector.ReadLine()))
+                Mecanismo = "LOGIN"
+                Escritor.WriteLine("235 OK")
+            ElseIf Orden.StartsWith("AUTH XOAUTH2 ") Then
+                ' "user=...^Aauth=Bearer token^A^A"
+                Contraseña = Encoding.UTF8.GetString(Convert.FromBase64String(Linea.Substring(13).Trim())).Split(ChrW(1))(1).Substring(12)
+                Mecanismo = "XOAUTH2"
                 Escritor.WriteLine("235 OK")
             ElseIf Orden.StartsWith("MAIL FROM:") Then
-                Actual = New Mensaje With {.Remitente = Linea.Substring(10).Trim().Trim("<"c, ">"c), .Contraseña = Contraseña}
+                Actual = New Mensaje With {.Remitente = Linea.Substring(10).Trim().Trim("<"c, ">"c), .Contraseña = Contraseña, .Mecanismo = Mecanismo}
                 Escritor.WriteLine("250 OK")
             ElseIf Orden.StartsWith("RCPT TO:") Then
                 Actual.Destinatarios.Add(Linea.Substring(8).Trim().Trim("<"c, ">"c))

@@ -43,8 +43,8 @@ Public Class CorreoOAuth2
                 Destinatario = CC
                 CC = ""
             End If
-            ' MailMessage rejects line breaks in the subject. Only the CRLF pair is replaced here.
-            Asunto = Asunto.Replace(Environment.NewLine, " ")
+            ' MailMessage rejects line breaks in the subject: the pair and a lone CR or LF are replaced.
+            Asunto = Asunto.Replace(Environment.NewLine, " ").Replace(vbCr, " ").Replace(vbLf, " ")
             Dim mail As New MailMessage
             mail.Subject = Asunto
             mail.Body = Cuerpo
@@ -54,14 +54,12 @@ Public Class CorreoOAuth2
                 mail.To.Add(New MailAddress(Dir.Trim, Dir.Trim, Encoding.UTF8))
             Next
             If Not String.IsNullOrEmpty(CC) Then
-                ' Unlike To, empty entries are not skipped here, so CC must not end with or repeat
-                ' a semicolon.
-                For Each Dir As String In CC.Split(";"c)
+                For Each Dir As String In CC.Split(";"c).Where(Function(d) Not String.IsNullOrWhiteSpace(d))
                     mail.CC.Add(Dir.Trim)
                 Next
             End If
             If Not String.IsNullOrEmpty(BCC) Then
-                For Each Dir As String In BCC.Split(";"c)
+                For Each Dir As String In BCC.Split(";"c).Where(Function(d) Not String.IsNullOrWhiteSpace(d))
                     mail.Bcc.Add(Dir.Trim)
                 Next
             End If
@@ -81,20 +79,21 @@ Public Class CorreoOAuth2
                     mail.AlternateViews.Add(av)
                 Next
             End If
-            Dim smtpServer As New SmtpClient(ServidorSMTP, Puerto)
-            smtpServer.EnableSsl = UsarSSL
+            Using smtpServer As New MailKit.Net.Smtp.SmtpClient
+                ' Obtener el token con OAuth2
+                Dim token As String = Await GetOAuthToken(ClientId, TenantId, ClientSecret, Remitente)
 
-            ' Obtener el token con OAuth2
-            Dim token As String = Await GetOAuthToken(ClientId, TenantId, ClientSecret, Remitente)
-
-            ' Usar el token en la conexión SMTP
-            smtpServer.Credentials = New Net.NetworkCredential(Remitente, token)
-            smtpServer.UseDefaultCredentials = False
-            ' This setting applies to the whole process, not just this client.
-            Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
-            ' The value is in milliseconds: 300000 is five minutes.
-            smtpServer.Timeout = 300000
-            Await smtpServer.SendMailAsync(mail)
+                ' This setting applies to the whole process, not just this client.
+                Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
+                ' The value is in milliseconds: 300000 is five minutes.
+                smtpServer.Timeout = 300000
+                ' UsarSSL asks for STARTTLS on the plain connection.
+                Await smtpServer.ConnectAsync(ServidorSMTP, Puerto, If(UsarSSL, MailKit.Security.SecureSocketOptions.StartTls, MailKit.Security.SecureSocketOptions.None))
+                ' Usar el token en la conexión SMTP (XOAUTH2)
+                Await smtpServer.AuthenticateAsync(New MailKit.Security.SaslMechanismOAuth2(Remitente, token))
+                Await smtpServer.SendAsync(MimeKit.MimeMessage.CreateFromMailMessage(mail))
+                Await smtpServer.DisconnectAsync(True)
+            End Using
         Catch ex As Exception
             ' Every failure, including token errors, leaves as this exception with the original
             ' kept as InnerException.
@@ -104,14 +103,16 @@ Public Class CorreoOAuth2
 
     Private Shared Async Function GetOAuthToken(ClientId As String, TenantId As String, ClientSecret As String, Remitente As String) As Task(Of String)
         ' Buscar token existente y si no existe, crear uno
-        Dim TokenMS As TokenMicrosoft = ListadoTokens.FirstOrDefault(Function(x) x.id = ClientId & "-" & TenantId)
-        If TokenMS Is Nothing Then
-            TokenMS = New TokenMicrosoft() With {.id = ClientId & "-" & TenantId}
-            ListadoTokens.Add(TokenMS)
-        End If
+        Dim TokenMS As TokenMicrosoft
+        SyncLock ListadoTokens
+            TokenMS = ListadoTokens.FirstOrDefault(Function(x) x.id = ClientId & "-" & TenantId)
+            If TokenMS Is Nothing Then
+                TokenMS = New TokenMicrosoft() With {.id = ClientId & "-" & TenantId}
+                ListadoTokens.Add(TokenMS)
+            End If
+        End SyncLock
         ' Verificar si el token existe y no ha caducado (hace menos de 30 minutos)
         If Not TokenMS.FechaCreacion.HasValue OrElse (DateTime.UtcNow.Subtract(TokenMS.FechaCreacion.Value).TotalMinutes > 30) Then
-            TokenMS.FechaCreacion = DateTime.UtcNow
             Dim result As AuthenticationResult = Nothing
             ' Si se proporciona un ClientSecret, usamos flujo de credenciales de cliente
             Dim scopes As String() = New String() {"https://outlook.office365.com/.default"}
@@ -122,6 +123,7 @@ Public Class CorreoOAuth2
                 Try
                     result = Await clientApp.AcquireTokenForClient(scopes).ExecuteAsync()
                     TokenMS.Token = result.AccessToken
+                    TokenMS.FechaCreacion = DateTime.UtcNow
                     Return result.AccessToken
                 Catch ex As MsalServiceException
                     Throw New Exception($"Error al obtener token con credenciales de cliente: {ex.Message}", ex)
@@ -135,6 +137,7 @@ Public Class CorreoOAuth2
             Try
                 result = Await publicClientApp.AcquireTokenInteractive(scopes).ExecuteAsync()
                 TokenMS.Token = result.AccessToken
+                TokenMS.FechaCreacion = DateTime.UtcNow
                 Return result.AccessToken
             Catch ex As MsalServiceException
                 Throw New Exception($"Error al obtener token interactivo: {ex.Message}", ex)

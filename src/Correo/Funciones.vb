@@ -11,25 +11,28 @@ Namespace norbeno.Correo
 			If FicherosAdjuntos IsNot Nothing AndAlso FicherosAdjuntos.Count = 1 AndAlso NombreFicherosAdjuntos(0).EndsWith(".html.zip") Then
 				'Extraemos
 				Dim directorioRuta As String = Utilidades.ObtieneDirectorioAleatorio()
-				zip.ExtraeTodoDeZip(FicherosAdjuntos(0), directorioRuta, False)
-				'Primero el que tenga el codigo html
-				Dim ficheroHtml As String = IO.Directory.GetFiles(directorioRuta, "*.html")(0)
-				Dim codigoHtml As String = System.Text.Encoding.UTF8.GetString(IO.File.ReadAllBytes(ficheroHtml))
-				'Creamos el AlternateView para aplicarle el contenido html
-				Dim alternateView As System.Net.Mail.AlternateView
-				alternateView = System.Net.Mail.AlternateView.CreateAlternateViewFromString(codigoHtml, Nothing, "text/html")
-				'Aplicamos los recursos de las imagenes
-				Dim directorioImagenes As String = IO.Directory.GetDirectories(directorioRuta)(0)
-				Dim imagenes() As String = IO.Directory.GetFiles(directorioImagenes)
-				For Each imagen As String In imagenes
-					Dim linkIMG As New System.Net.Mail.LinkedResource(New IO.MemoryStream(IO.File.ReadAllBytes(imagen)), "image/" & IO.Path.GetExtension(imagen).Trim("."c))
-					linkIMG.ContentId = IO.Path.GetFileNameWithoutExtension(imagen)
-					alternateView.LinkedResources.Add(linkIMG)
-				Next
-				Dim listaAlternateViews As New List(Of System.Net.Mail.AlternateView)
-				listaAlternateViews.Add(alternateView)
-				EnviaCorreoHtml(ServidorSMTP, Remitente, Destinatario, Asunto, Cuerpo, Nothing, listaAlternateViews, CC, BCC, CuentaCorreo, ContraseñaCorreo, Puerto, UsarSSL, True, ResponderA, NombreRemitente)
-				IO.Directory.Delete(directorioRuta, True)
+				Try
+					zip.ExtraeTodoDeZip(FicherosAdjuntos(0), directorioRuta, False)
+					'Primero el que tenga el codigo html
+					Dim ficheroHtml As String = IO.Directory.GetFiles(directorioRuta, "*.html")(0)
+					Dim codigoHtml As String = System.Text.Encoding.UTF8.GetString(IO.File.ReadAllBytes(ficheroHtml))
+					'Creamos el AlternateView para aplicarle el contenido html
+					Dim alternateView As System.Net.Mail.AlternateView
+					alternateView = System.Net.Mail.AlternateView.CreateAlternateViewFromString(codigoHtml, Nothing, "text/html")
+					'Aplicamos los recursos de las imagenes
+					Dim directorioImagenes As String = IO.Directory.GetDirectories(directorioRuta)(0)
+					Dim imagenes() As String = IO.Directory.GetFiles(directorioImagenes)
+					For Each imagen As String In imagenes
+						Dim linkIMG As New System.Net.Mail.LinkedResource(New IO.MemoryStream(IO.File.ReadAllBytes(imagen)), "image/" & IO.Path.GetExtension(imagen).Trim("."c))
+						linkIMG.ContentId = IO.Path.GetFileNameWithoutExtension(imagen)
+						alternateView.LinkedResources.Add(linkIMG)
+					Next
+					Dim listaAlternateViews As New List(Of System.Net.Mail.AlternateView)
+					listaAlternateViews.Add(alternateView)
+					EnviaCorreoHtml(ServidorSMTP, Remitente, Destinatario, Asunto, Cuerpo, Nothing, listaAlternateViews, CC, BCC, CuentaCorreo, ContraseñaCorreo, Puerto, UsarSSL, True, ResponderA, NombreRemitente)
+				Finally
+					IO.Directory.Delete(directorioRuta, True)
+				End Try
 			Else
 				EnviaCorreo(ServidorSMTP, Remitente, Destinatario, Asunto, Cuerpo, FicherosAdjuntos, NombreFicherosAdjuntos, CC, BCC, CuentaCorreo, ContraseñaCorreo, Puerto, UsarSSL, CuerpoenHTML, ResponderA, NombreRemitente)
 			End If
@@ -65,7 +68,9 @@ Namespace norbeno.Correo
 				Dim listadestinatarios() As String = Destinatario.Split(";")
 				For Each destin As String In listadestinatarios
 					Destinatario = destin
-					mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim()))
+					If Destinatario.Trim() <> "" Then
+						mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim()))
+					End If
 				Next
 				mensaje.BodyEncoding = System.Text.Encoding.Default
 				If ResponderA Is Nothing OrElse String.IsNullOrWhiteSpace(ResponderA) Then
@@ -82,14 +87,18 @@ Namespace norbeno.Correo
 				If CC <> "" Then
 					Dim acc() As String = CC.Split(";")
 					For Each c As String In acc
-						mensaje.CC.Add(c)
+						If c <> "" Then
+							mensaje.CC.Add(c)
+						End If
 					Next
 				End If
 
 				If BCC <> "" Then
 					Dim lBCC() As String = BCC.Split(";")
 					For Each b As String In lBCC
-						mensaje.Bcc.Add(b)
+						If b <> "" Then
+							mensaje.Bcc.Add(b)
+						End If
 					Next
 				End If
 				If AttachMents IsNot Nothing Then
@@ -116,7 +125,7 @@ Namespace norbeno.Correo
 				End If
 
 				clienteCorreo.EnableSsl = UsarSSL
-				ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+				ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 				ServicePointManager.ServerCertificateValidationCallback =
 						New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 				clienteCorreo.Send(mensaje)
@@ -219,7 +228,7 @@ Namespace norbeno.Correo
 				End If
 
 				clienteCorreo.EnableSsl = UsarSSL
-				ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+				ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 				ServicePointManager.ServerCertificateValidationCallback =
 						New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 				clienteCorreo.Timeout = 300000
@@ -250,7 +259,9 @@ Namespace norbeno.Correo
                 Dim listadestinatarios() As String = Destinatario.Split(";")
                 For Each destin As String In listadestinatarios
                     Destinatario = destin
-                    mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+                    If Destinatario.Trim() <> "" Then
+                        mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+                    End If
                 Next
                 mensaje.BodyEncoding = System.Text.Encoding.Default
                 If ResponderA Is Nothing OrElse String.IsNullOrWhiteSpace(ResponderA) Then
@@ -267,14 +278,18 @@ Namespace norbeno.Correo
                 If CC <> "" Then
                     Dim acc() As String = CC.Split(";")
                     For Each c As String In acc
-                        mensaje.CC.Add(c)
+                        If c <> "" Then
+                            mensaje.CC.Add(c)
+                        End If
                     Next
                 End If
 
                 If BCC <> "" Then
                     Dim lBCC() As String = BCC.Split(";")
                     For Each b As String In lBCC
-                        mensaje.Bcc.Add(b)
+                        If b <> "" Then
+                            mensaje.Bcc.Add(b)
+                        End If
                     Next
                 End If
                 If FicherosAdjuntos IsNot Nothing Then
@@ -298,7 +313,7 @@ Namespace norbeno.Correo
                 End If
 
                 clienteCorreo.EnableSsl = UsarSSL
-                ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+                ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 ServicePointManager.ServerCertificateValidationCallback =
                         New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 
@@ -322,7 +337,9 @@ Namespace norbeno.Correo
 				Dim listadestinatarios() As String = Destinatario.Split(";")
 				For Each destin As String In listadestinatarios
 					Destinatario = destin
-					mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+					If Destinatario.Trim() <> "" Then
+						mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+					End If
 				Next
 				mensaje.BodyEncoding = System.Text.Encoding.Default
 				If ResponderA Is Nothing OrElse String.IsNullOrWhiteSpace(ResponderA) Then
@@ -337,11 +354,21 @@ Namespace norbeno.Correo
 				mensaje.IsBodyHtml = CuerpoenHTML
 
 				If CC <> "" Then
-					mensaje.CC.Add(CC)
+					Dim acc() As String = CC.Split(";")
+					For Each c As String In acc
+						If c <> "" Then
+							mensaje.CC.Add(c)
+						End If
+					Next
 				End If
 
 				If BCC <> "" Then
-					mensaje.Bcc.Add(BCC)
+					Dim lBCC() As String = BCC.Split(";")
+					For Each b As String In lBCC
+						If b <> "" Then
+							mensaje.Bcc.Add(b)
+						End If
+					Next
 				End If
 				If FicherosAdjuntos IsNot Nothing Then
                     Dim A As Attachment
@@ -365,7 +392,7 @@ Namespace norbeno.Correo
                 End If
 
                 clienteCorreo.EnableSsl = UsarSSL
-                ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+                ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 ServicePointManager.ServerCertificateValidationCallback =
                         New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 
@@ -401,13 +428,17 @@ Namespace norbeno.Correo
 				If cc <> "" Then
 					Dim acc() As String = cc.Split(";")
 					For Each c As String In acc
-						mensaje.CC.Add(c)
+						If c <> "" Then
+							mensaje.CC.Add(c)
+						End If
 					Next
 				End If
 				If bcc <> "" Then
 					Dim lBCC() As String = bcc.Split(";")
 					For Each b As String In lBCC
-						mensaje.Bcc.Add(b)
+						If b <> "" Then
+							mensaje.Bcc.Add(b)
+						End If
 					Next
 				End If
 				If ficherosAdjuntos IsNot Nothing Then
@@ -431,7 +462,7 @@ Namespace norbeno.Correo
 				End If
 
 				clienteCorreo.EnableSsl = usarSSL
-				ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+				ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 				ServicePointManager.ServerCertificateValidationCallback =
 						New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 				clienteCorreo.Send(mensaje)
@@ -450,6 +481,7 @@ Namespace norbeno.Correo
                 If NombreRemitente = "" Then
                     NombreRemitente = Remitente
                 End If
+                Asunto = Asunto.Replace(Environment.NewLine, " ")
 
                 Dim mensaje As New MailMessage
                 mensaje.Body = Cuerpo
@@ -457,7 +489,9 @@ Namespace norbeno.Correo
 				Dim listadestinatarios() As String = Destinatario.Split(";")
 				For Each destin As String In listadestinatarios
 					Destinatario = destin
-					mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+					If Destinatario.Trim() <> "" Then
+						mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+					End If
 				Next
 				mensaje.BodyEncoding = System.Text.Encoding.Default
 				mensaje.ReplyTo = New MailAddress(Remitente, NombreRemitente, System.Text.Encoding.UTF8)
@@ -501,7 +535,7 @@ Namespace norbeno.Correo
 				End If
 
 				clienteCorreo.EnableSsl = UsarSSL
-				ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+				ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 				ServicePointManager.ServerCertificateValidationCallback =
 						New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
 				clienteCorreo.Send(mensaje)
@@ -518,6 +552,7 @@ Namespace norbeno.Correo
                 If NombreRemitente = "" Then
                     NombreRemitente = Remitente
                 End If
+                Asunto = Asunto.Replace(Environment.NewLine, " ")
 
                 Dim mensaje As New MailMessage
                 mensaje.Body = Cuerpo
@@ -525,17 +560,29 @@ Namespace norbeno.Correo
                 Dim listadestinatarios() As String = Destinatario.Split(";")
                 For Each destin As String In listadestinatarios
                     Destinatario = destin
-                    mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+                    If Destinatario.Trim() <> "" Then
+                        mensaje.To.Add(New MailAddress(Destinatario.Trim(), Destinatario.Trim(), System.Text.Encoding.UTF8))
+                    End If
                 Next
                 mensaje.BodyEncoding = System.Text.Encoding.Default
                 mensaje.ReplyTo = New MailAddress(Remitente, NombreRemitente, System.Text.Encoding.UTF8)
                 mensaje.Sender = New MailAddress(Remitente, NombreRemitente, System.Text.Encoding.UTF8)
                 mensaje.From = New MailAddress(Remitente, NombreRemitente, System.Text.Encoding.UTF8)
                 If CC <> "" Then
-                    mensaje.CC.Add(CC)
+                    Dim acc() As String = CC.Split(";")
+                    For Each c As String In acc
+                        If c <> "" Then
+                            mensaje.CC.Add(c)
+                        End If
+                    Next
                 End If
                 If BCC <> "" Then
-                    mensaje.Bcc.Add(BCC)
+                    Dim lBCC() As String = BCC.Split(";")
+                    For Each b As String In lBCC
+                        If b <> "" Then
+                            mensaje.Bcc.Add(b)
+                        End If
+                    Next
                 End If
                 If FicherosAdjuntos IsNot Nothing Then
                     Dim A As Attachment
@@ -576,7 +623,7 @@ Namespace norbeno.Correo
                 End If
 
                 clienteCorreo.EnableSsl = UsarSSL
-                ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+                ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 ServicePointManager.ServerCertificateValidationCallback =
                         New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
                 clienteCorreo.Send(mensaje)
@@ -612,7 +659,9 @@ Namespace norbeno.Correo
                 Dim listadestinatarios() As String = destinatario.Split(";")
                 For Each destin As String In listadestinatarios
                     destinatario = destin
-                    mensaje.To.Add(New MailAddress(destinatario.Trim(), destinatario.Trim(), System.Text.Encoding.UTF8))
+                    If destinatario.Trim() <> "" Then
+                        mensaje.To.Add(New MailAddress(destinatario.Trim(), destinatario.Trim(), System.Text.Encoding.UTF8))
+                    End If
                 Next
                 mensaje.BodyEncoding = System.Text.Encoding.Default
                 If ResponderA Is Nothing OrElse String.IsNullOrWhiteSpace(ResponderA) Then
@@ -625,10 +674,20 @@ Namespace norbeno.Correo
                 mensaje.Sender = New MailAddress(remitente, NombreRemitente)
                 mensaje.From = New MailAddress(remitente, NombreRemitente)
                 If cc <> "" Then
-                    mensaje.CC.Add(cc)
+                    Dim acc() As String = cc.Split(";")
+                    For Each c As String In acc
+                        If c <> "" Then
+                            mensaje.CC.Add(c)
+                        End If
+                    Next
                 End If
                 If bcc <> "" Then
-                    mensaje.Bcc.Add(bcc)
+                    Dim lBCC() As String = bcc.Split(";")
+                    For Each b As String In lBCC
+                        If b <> "" Then
+                            mensaje.Bcc.Add(b)
+                        End If
+                    Next
                 End If
                 If adjuntos IsNot Nothing Then
                     If adjuntos.Count > 0 Then
@@ -650,7 +709,7 @@ Namespace norbeno.Correo
                 End If
 
                 clienteCorreo.EnableSsl = usarSSL
-                ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+                ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 ServicePointManager.ServerCertificateValidationCallback =
                         New RemoteCertificateValidationCallback(Function(remitenteValidacion As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
                 clienteCorreo.Send(mensaje)
@@ -697,10 +756,20 @@ Namespace norbeno.Correo
 
                     mensaje.Sender = New MailAddress(remitente, NombreRemitente)
                     If CC <> "" Then
-                        mensaje.CC.Add(CC)
+                        Dim acc() As String = CC.Split(";")
+                        For Each c As String In acc
+                            If c <> "" Then
+                                mensaje.CC.Add(c)
+                            End If
+                        Next
                     End If
                     If BCC <> "" Then
-                        mensaje.Bcc.Add(BCC)
+                        Dim lBCC() As String = BCC.Split(";")
+                        For Each b As String In lBCC
+                            If b <> "" Then
+                                mensaje.Bcc.Add(b)
+                            End If
+                        Next
                     End If
 
                     If ficherosAdjuntos IsNot Nothing Then
@@ -727,7 +796,7 @@ Namespace norbeno.Correo
 
                     clienteCorreo.EnableSsl = usarSSL
 
-                    ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12
+                    ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                     ServicePointManager.ServerCertificateValidationCallback =
                         New RemoteCertificateValidationCallback(Function(s As Object, certificate As X509Certificate, chain As X509Chain, errores As SslPolicyErrors) errores = SslPolicyErrors.None)
                     clienteCorreo.Send(mensaje)
