@@ -526,11 +526,10 @@ public sealed class TsLogger : ILogger
                         // it, below LogFilePath.
                         string path1 = Path.Combine(currentConfiguration.LogFilePath, DateTime.Now.ToString("yyyy\\\\MM"));
                         Directory.CreateDirectory(path1);
-                        // The file name is stamped to the second. Entries written in the same
-                        // second by the same logger name share a file, and later seconds start new
-                        // files. The StreamWriter opens in append mode, so a shared file is
-                        // extended, not overwritten.
-                        string logFileName = $"{DateTime.Now:yyyy-MM-dd_HH·mm·sszz}_{_name}.log";
+                        // The file name is stamped to the day. Entries written on the same day by
+                        // the same logger name share a file. The StreamWriter opens in append mode,
+                        // so a shared file is extended, not overwritten.
+                        string logFileName = $"{DateTime.Now:yyyy-MM-dd}_{_name}.log";
                         string logFilePath = Path.Combine(path1, logFileName);
                         using (StreamWriter writer = new StreamWriter(logFilePath, true))
                         {

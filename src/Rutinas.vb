@@ -225,7 +225,7 @@ Public Class Rutinas
             sValortag = "|" & sValortag & "|"
 
             If InStr(1, "|" & sValortag & "|", "|" & sToken & "=", CompareMethod.Text) > 0 Then
-                Ttagi = Mid(sValortag, InStr(1, sValortag, "|" & sToken & "=", CompareMethod.Binary) + Len(sToken) + 2, InStr(1, Mid(sValortag, InStr(1, sValortag, "|" & sToken & "=", CompareMethod.Binary) + Len(sToken) + 2), "|", CompareMethod.Binary) - 1)
+                Ttagi = Mid(sValortag, InStr(1, sValortag, "|" & sToken & "=", CompareMethod.Text) + Len(sToken) + 2, InStr(1, Mid(sValortag, InStr(1, sValortag, "|" & sToken & "=", CompareMethod.Text) + Len(sToken) + 2), "|", CompareMethod.Binary) - 1)
             End If
 
         Catch Ex As Exception

@@ -18,6 +18,8 @@ Namespace Dart.PowerTCP.SecureFtp
     End Class
 
     Public Class Ftp
+        Inherits System.ComponentModel.Component
+
         Public Property Server As String
         Public Property ServerPort As Integer = 21
         Public Property Security As Security

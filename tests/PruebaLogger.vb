@@ -25,7 +25,8 @@ Public Class PruebaLogger
         Dim Config As New TsLoggerConfiguration With {.LogToFile = True, .LogFilePath = Carpeta, .LogToDebug = False}
         Registra(New TsLogger("fichero", Config), LogLevel.Warning, "hola fichero")
         Dim Ficheros = Directory.GetFiles(Path.Combine(Carpeta, Date.Now.ToString("yyyy"), Date.Now.ToString("MM")), "*_fichero.log")
-        Assert.Single(Ficheros)
+        ' One file a day.
+        Assert.Equal(Date.Now.ToString("yyyy-MM-dd") & "_fichero.log", Path.GetFileName(Assert.Single(Ficheros)))
         Assert.Matches("^\d{4}-\d\d-\d\d_\d\d·\d\d·\d\d[+-]\d\d \[ 7: Warning     \] fichero - hola fichero$", File.ReadAllText(Ficheros(0)).TrimEnd())
         Config.LogFilePath = Nothing
         Registra(New TsLogger("fichero", Config), LogLevel.Warning, "sin ruta")

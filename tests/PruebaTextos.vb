@@ -50,6 +50,7 @@ Public Class PruebaTextos
         Assert.Equal(Of Date?)(New Date(2024, 3, 5, 10, 20, 30), "05/03/2024 10:20:30".FechaHoraStringADateTime())
         Assert.Equal(Of Date?)(New Date(2024, 3, 5, 10, 20, 0), "05/03/2024 10:20".FechaHoraStringADateTime())
         Assert.Equal(Of Date?)(New Date(2022, 1, 1, 23, 59, 0), "2022-01-01T23:59".FechaHoraStringADateTime())
+        Assert.Equal(Of Date?)(New Date(2022, 1, 1, 23, 59, 0), "20220101 23:59".FechaHoraStringADateTime())
         Assert.Equal(Of Date?)(New Date(2022, 1, 1, 9, 30, 0), "20220101.0950".FechaHoraStringADateTime())
         Assert.Equal(Of Date?)(New Date(2024, 3, 5, 9, 7, 1), "2024-03-05 09:07:01".FechaHoraStringADateTime())
         Assert.Equal(Of Date?)(New Date(2024, 3, 5, 9, 7, 1), "20240305090701".FechaHoraStringADateTime())

@@ -89,8 +89,10 @@ Public Class CorreoOAuth2
                 smtpServer.Timeout = 300000
                 ' UsarSSL asks for STARTTLS on the plain connection.
                 Await smtpServer.ConnectAsync(ServidorSMTP, Puerto, If(UsarSSL, MailKit.Security.SecureSocketOptions.StartTls, MailKit.Security.SecureSocketOptions.None))
-                ' Usar el token en la conexión SMTP (XOAUTH2)
-                Await smtpServer.AuthenticateAsync(New MailKit.Security.SaslMechanismOAuth2(Remitente, token))
+                ' Usar el token en la conexión SMTP (XOAUTH2), when the server asks for a login
+                If smtpServer.Capabilities.HasFlag(MailKit.Net.Smtp.SmtpCapabilities.Authentication) Then
+                    Await smtpServer.AuthenticateAsync(New MailKit.Security.SaslMechanismOAuth2(Remitente, token))
+                End If
                 Await smtpServer.SendAsync(MimeKit.MimeMessage.CreateFromMailMessage(mail))
                 Await smtpServer.DisconnectAsync(True)
             End Using

@@ -603,6 +603,9 @@ Namespace norbeno.Extensiones
                     ' The parts are read at fixed positions, so any separators work:
                     ' "2022-01-01T23:59".
                     Return New DateTime(CInt(Fecha.Substring(0, 4)), CInt(Fecha.Substring(5, 2)), CInt(Fecha.Substring(8, 2)), CInt(Fecha.Substring(11, 2)), CInt(Fecha.Substring(14, 2)), 0)
+                ElseIf Fecha.Length >= 14 AndAlso Fecha.Substring(8, 1) = " " Then  ' Formato "yyyyMMdd HH:mm[:ss]"
+                    Dim Horas() As String = Fecha.Substring(9).Split(":")
+                    Return New DateTime(CInt(Fecha.Substring(0, 4)), CInt(Fecha.Substring(4, 2)), CInt(Fecha.Substring(6, 2)), CInt(Horas(0)), CInt(Horas(1)), If(Horas.Length > 2, CInt(Horas(2)), 0))
                 ElseIf Fecha.Contains(".") Then   'YYYYMMDD.HHMMSSFFF
                     ' The digits after the dot are read as hours plus hundredths of an hour, not
                     ' as minutes. Only the first four are used and short ones are padded on the
@@ -624,9 +627,7 @@ Namespace norbeno.Extensiones
                 ElseIf Fecha.Length = 12 Then  'YYYYMMDDHHMM
                     Return New DateTime(CInt(Fecha.Substring(0, 4)), CInt(Fecha.Substring(4, 2)), CInt(Fecha.Substring(6, 2)), CInt(Fecha.Substring(8, 2)), CInt(Fecha.Substring(10, 2)), 0)
                 ElseIf Fecha.Length = 11 Then
-                    ' Passes True, so an invalid 11-character date returns Nothing even when the
-                    ' caller asked for an exception.
-                    Return FechaStringADate(Fecha, True)
+                    Return FechaStringADate(Fecha, NuloSiInvalido)
                 Else 'Es o un formato incorrecto o YYYYMMDD
                     ' Only the first eight characters are read; shorter strings fail in Substring
                     ' and go to the catch block.

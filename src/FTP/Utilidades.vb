@@ -8,34 +8,35 @@ Public Class Utilidades
                                    FicheroDestino As String,
                                    ServidorFTP As ServidorFTP)
         Try
-            Dim GestorFTP As New Dart.PowerTCP.SecureFtp.Ftp
-            With GestorFTP
-                .Server = ServidorFTP.Servidor
-                .ServerPort = ServidorFTP.Puerto
-                .Security = ServidorFTP.Seguridad
-                .Passive = ServidorFTP.Pasivo
-                .Timeout = ServidorFTP.Timeout
-                .Username = ServidorFTP.Usuario
-                .Password = ServidorFTP.Contraseña
-            End With ' GestorFTP
+            Using GestorFTP As New Dart.PowerTCP.SecureFtp.Ftp
+                With GestorFTP
+                    .Server = ServidorFTP.Servidor
+                    .ServerPort = ServidorFTP.Puerto
+                    .Security = ServidorFTP.Seguridad
+                    .Passive = ServidorFTP.Pasivo
+                    .Timeout = ServidorFTP.Timeout
+                    .Username = ServidorFTP.Usuario
+                    .Password = ServidorFTP.Contraseña
+                End With ' GestorFTP
 
-            ' The upload goes to FicheroDestino plus ".tmp", e.g. "datos.txt.tmp", so the final
-            ' name appears only after a complete transfer.
-            Dim FicheroTransferido As FtpFile =
-                GestorFTP.Put(FicheroOrigen, FicheroDestino & ".tmp")
+                ' The upload goes to FicheroDestino plus ".tmp", e.g. "datos.txt.tmp", so the final
+                ' name appears only after a complete transfer.
+                Dim FicheroTransferido As FtpFile =
+                    GestorFTP.Put(FicheroOrigen, FicheroDestino & ".tmp")
 
-            ' Any status other than Complete raises FTP_ERROR.NOCOMPLETO and skips the rename.
-            Select Case FicheroTransferido.Status
-                Case FtpFileStatus.Complete
-                Case Else
-                    Throw New PKICOAATSE.TSException("Fichero No Transferido. Status: " &
-                                                     FicheroTransferido.Status.ToString,
-                                                     "FTP_ERROR.NOCOMPLETO")
+                ' Any status other than Complete raises FTP_ERROR.NOCOMPLETO and skips the rename.
+                Select Case FicheroTransferido.Status
+                    Case FtpFileStatus.Complete
+                    Case Else
+                        Throw New PKICOAATSE.TSException("Fichero No Transferido. Status: " &
+                                                         FicheroTransferido.Status.ToString,
+                                                         "FTP_ERROR.NOCOMPLETO")
 
-            End Select
+                End Select
 
-            GestorFTP.Rename(FicheroDestino & ".tmp",
-                             FicheroDestino)
+                GestorFTP.Rename(FicheroDestino & ".tmp",
+                                 FicheroDestino)
+            End Using
 
 
         Catch ex As PKICOAATSE.TSException
