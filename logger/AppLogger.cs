@@ -5,7 +5,6 @@ using System.Net.Http;
 using System.Threading.Tasks;
 using System.Collections.Generic;
 using Microsoft.Extensions.Logging;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace norbeno;
 
@@ -62,7 +61,7 @@ public sealed class TsLoggerConfiguration
     /// <summary>
     /// Nivel mínimo de registro siendo <see cref="LogLevel.Trace"/> el más detallado y <see cref="LogLevel.None"/> el menos detallado. Por defecto, <see cref="LogLevel.Trace"/>.
     /// </summary>
-    private LogLevel __minimumLogLevel;
+    private LogLevel _minimumLogLevel;
     /// <summary>
     /// Indica si se debe registrar en consola.
     /// </summary>
@@ -174,22 +173,6 @@ public sealed class TsLoggerConfiguration
     }
 
     /// <summary>
-    /// Nivel mínimo de registro siendo <see cref="Microsoft.Extensions.Logging.LogLevel.Trace"/> el más detallado
-    /// y <see cref="Microsoft.Extensions.Logging.LogLevel.None"/> el menos detallado.
-    /// </summary>
-    private Microsoft.Extensions.Logging.LogLevel _minimumLogLevel
-    {
-        get
-        {
-            return this.__minimumLogLevel;
-        }
-        set
-        {
-            this.__minimumLogLevel = value;
-        }
-    }
-
-    /// <summary>
     /// Obtiene o establece el nivel mínimo de registro.
     /// </summary>
     public string MinimumLogLevel
@@ -198,21 +181,21 @@ public sealed class TsLoggerConfiguration
         {
             // The level is exposed as its integer value in text, not its name. Trace gives "0" and
             // Critical gives "5".
-            return Conversions.ToString((int)this._minimumLogLevel);
+            return ((int)this._minimumLogLevel).ToString();
         }
 
         set
         {
-            Microsoft.Extensions.Logging.LogLevel parsedLevel = this._minimumLogLevel;
+            Microsoft.Extensions.Logging.LogLevel parsedLevel;
             // TryParse ignores case and accepts either a level name or a number. So "warning",
             // "Warning" and "3" all give the same result, and the text the getter returns can be
             // assigned back.
-            bool flag = Enum.TryParse<Microsoft.Extensions.Logging.LogLevel>(value, true, out parsedLevel);
+            bool parsed = Enum.TryParse<Microsoft.Extensions.Logging.LogLevel>(value, true, out parsedLevel);
             this._minimumLogLevel = parsedLevel;
 
             // Unparseable text, including null, falls back to Trace, so a bad setting logs
             // everything instead of nothing.
-            if (!flag)
+            if (!parsed)
                 this._minimumLogLevel = Microsoft.Extensions.Logging.LogLevel.Trace;
         }
     }
@@ -450,7 +433,7 @@ public sealed class TsLogger : ILogger
     {
         // MinimumLogLevel holds the level as its numeric text, so it is parsed back into a number
         // here. For example, Warning is stored as "3", and every level from 3 upward passes.
-        return logLevel >= (Microsoft.Extensions.Logging.LogLevel) Conversions.ToDouble(GetCurrentConfiguration().MinimumLogLevel);
+        return logLevel >= (Microsoft.Extensions.Logging.LogLevel) int.Parse(GetCurrentConfiguration().MinimumLogLevel);
     }
 
     /// <summary>
@@ -464,8 +447,6 @@ public sealed class TsLogger : ILogger
     /// <typeparam name="TState">Tipo del objeto a ser registrado.</typeparam>
     public void Log<TState>(Microsoft.Extensions.Logging.LogLevel logLevel, EventId eventId, TState state, Exception exception, Func<TState, Exception, string> formatter)
     {
-        TState state1 = state;
-
         // The logger swallows its own errors so that logging never breaks the calling code. Errors
         // go only to debug output.
         try
@@ -489,7 +470,7 @@ public sealed class TsLogger : ILogger
             }
             // The event id is right-aligned to width 2 and the level name is left-aligned to width
             // 12, so columns line up across entries.
-            string formattedMessage = $"[{eventId.Id,2}: {logLevel,-12}] {_name} - {formatter(state1, exception)}{sourceInfo}";
+            string formattedMessage = $"[{eventId.Id,2}: {logLevel,-12}] {_name} - {formatter(state, exception)}{sourceInfo}";
             // The time uses a middle dot instead of a colon, so the same pattern is usable in the
             // file name built below. "zz" appends the UTC offset in hours.
             string formattedDateTime = DateTime.Now.ToString("yyyy-MM-dd_HH·mm·sszz");
@@ -524,13 +505,13 @@ public sealed class TsLogger : ILogger
                         // In the custom date format the doubled backslash is an escaped literal
                         // backslash. This gives one subfolder per year with one per month inside
                         // it, below LogFilePath.
-                        string path1 = Path.Combine(currentConfiguration.LogFilePath, DateTime.Now.ToString("yyyy\\\\MM"));
-                        Directory.CreateDirectory(path1);
+                        string monthFolder = Path.Combine(currentConfiguration.LogFilePath, DateTime.Now.ToString("yyyy\\\\MM"));
+                        Directory.CreateDirectory(monthFolder);
                         // The file name is stamped to the day. Entries written on the same day by
                         // the same logger name share a file. The StreamWriter opens in append mode,
                         // so a shared file is extended, not overwritten.
                         string logFileName = $"{DateTime.Now:yyyy-MM-dd}_{_name}.log";
-                        string logFilePath = Path.Combine(path1, logFileName);
+                        string logFilePath = Path.Combine(monthFolder, logFileName);
                         using (StreamWriter writer = new StreamWriter(logFilePath, true))
                         {
                             writer.WriteLine(formattedMessageWithDateTime);
@@ -550,14 +531,12 @@ public sealed class TsLogger : ILogger
             // Error, warnings reach the console or file but not the phone.
             if (currentConfiguration.LogToPushover && logLevel >= currentConfiguration.PushoverMinimumLogLevel)
             {
-                Dictionary<string, string> dictionary = new Dictionary<string, string>();
-                {
-                    dictionary.Add("token", "PUSHOVER_APP_TOKEN");
-                    dictionary.Add("user", "PUSHOVER_USER_KEY");
-                    dictionary.Add("message", formattedMessage);
-                    dictionary.Add("title", $"{_name}");
-                    dictionary.Add("priority", GetPushoverPriority(logLevel));
-                }
+                Dictionary<string, string> pushoverFields = new Dictionary<string, string>();
+                pushoverFields.Add("token", "PUSHOVER_APP_TOKEN");
+                pushoverFields.Add("user", "PUSHOVER_USER_KEY");
+                pushoverFields.Add("message", formattedMessage);
+                pushoverFields.Add("title", _name);
+                pushoverFields.Add("priority", GetPushoverPriority(logLevel));
                 // In background mode this method returns before the request finishes. A failure
                 // inside the task does not reach the catch below.
                 if (currentConfiguration.NetworkInSeparateThread)
@@ -566,7 +545,7 @@ public sealed class TsLogger : ILogger
                         using (HttpClient httpClient = new HttpClient())
                         {
                             // .Result blocks this task's thread until the server answers.
-                            HttpResponseMessage httpResponseMessage = httpClient.PostAsync("https://api.pushover.net/1/messages.json", new FormUrlEncodedContent(dictionary)).Result;
+                            HttpResponseMessage httpResponseMessage = httpClient.PostAsync("https://api.pushover.net/1/messages.json", new FormUrlEncodedContent(pushoverFields)).Result;
                             Debug.WriteLine(httpResponseMessage.ToString());
                         }
                     });
@@ -576,7 +555,7 @@ public sealed class TsLogger : ILogger
                     using HttpClient httpClient = new HttpClient();
                     // In foreground mode the caller waits for the full network round trip before
                     // Log returns.
-                    var httpResponseMessage = httpClient.PostAsync("https://api.pushover.net/1/messages.json", new FormUrlEncodedContent(dictionary)).Result;
+                    var httpResponseMessage = httpClient.PostAsync("https://api.pushover.net/1/messages.json", new FormUrlEncodedContent(pushoverFields)).Result;
                     Debug.WriteLine(httpResponseMessage.ToString());
                 }
             }
