@@ -11,25 +11,22 @@ Namespace norbeno
 Public Class Rutinas
 
     Public Shared Sub IniciaServicioNR(ByVal Puerto As Integer, ByVal Nombre As String, ByVal tipo As Type)
-        Dim hash As New Hashtable
-        hash("port") = Puerto
-        hash("name") = Nombre
-        Dim sps As New BinaryServerFormatterSinkProvider
-        sps.TypeFilterLevel = TypeFilterLevel.Low
-        Dim sinkProvider As New BinaryClientFormatterSinkProvider
-        Dim chan As New TcpChannel(hash, sinkProvider, sps)
+        Dim Propiedades As New Hashtable
+        Propiedades("port") = Puerto
+        Propiedades("name") = Nombre
+        Dim serverSinkProvider As New BinaryServerFormatterSinkProvider
+        serverSinkProvider.TypeFilterLevel = TypeFilterLevel.Low
+        Dim clientSinkProvider As New BinaryClientFormatterSinkProvider
+        Dim chan As New TcpChannel(Propiedades, clientSinkProvider, serverSinkProvider)
         RemotingConfiguration.RegisterWellKnownServiceType(tipo, Nombre + ".soap", WellKnownObjectMode.Singleton)
     End Sub
     Public Shared Function ObtieneObjetoServicioNR(ByVal Servidor As String, ByVal Puerto As Integer, ByVal Nombre As String) As IServicioNR
-        Dim mPuerto As String
-        mPuerto = Puerto
-        Return DirectCast(Activator.GetObject(GetType(IServicioNR), "tcp://" + Servidor + ":" + mPuerto + "/" + Nombre + ".soap"), IServicioNR)
+        Return DirectCast(Activator.GetObject(GetType(IServicioNR), "tcp://" & Servidor & ":" & Puerto & "/" & Nombre & ".soap"), IServicioNR)
     End Function
     Public Shared Function IniciarSesion(ByVal FicheroConfiguracion As String, ByVal Usuario As String, ByVal SHA1passwd As String, ByRef idGrupoBD As Integer, ByVal dllProcesos As String) As DatosSesionCliente
         Try
             'Conectando con la bd de norbeno
-            Dim DCS As New DatosConfiguracionServicio
-            DCS = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
+            Dim DCS As DatosConfiguracionServicio = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
             Dim bd As MySql.Data.MySqlClient.MySqlConnection
             bd = New MySql.Data.MySqlClient.MySqlConnection(bbdd.GeneraConnectionStringMySQL(DCS.BasesDatos(0).Servidor, DCS.BasesDatos(0).DataBase, DCS.BasesDatos(0).Usuario, DCS.BasesDatos(0).Password, DCS.BasesDatos(0).Puerto, 60))
             Dim drUsuarios As DataRow
@@ -58,8 +55,7 @@ Public Class Rutinas
         'idGrupoBD es el grupo de bases de datos al que pertenece el usuario que se ha conectado, su valor hay que obtenerlo en iniciarsesion
         Try
 
-            Dim DCS As New DatosConfiguracionServicio
-            DCS = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
+            Dim DCS As DatosConfiguracionServicio = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
             'Obteniendo la lista de las bases de datos
             Dim bd As MySql.Data.MySqlClient.MySqlConnection
             bd = New MySql.Data.MySqlClient.MySqlConnection(bbdd.GeneraConnectionStringMySQL(DCS.BasesDatos(0).Servidor, DCS.BasesDatos(0).DataBase, DCS.BasesDatos(0).Usuario, DCS.BasesDatos(0).Password, DCS.BasesDatos(0).Puerto, 60))
@@ -93,8 +89,7 @@ Public Class Rutinas
         'idGrupoBD es el grupo de bases de datos al que pertenece el usuario que se ha conectado, su valor hay que obtenerlo en iniciarsesion
         Try
 
-            Dim DCS As New DatosConfiguracionServicio
-            DCS = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
+            Dim DCS As DatosConfiguracionServicio = DatosConfiguracionServicio.CargaConfiguracion(FicheroConfiguracion, dllProcesos)
             'Obteniendo la lista de las bases de datos
             Dim bd As MySql.Data.MySqlClient.MySqlConnection
             bd = New MySql.Data.MySqlClient.MySqlConnection(bbdd.GeneraConnectionStringMySQL(DCS.BasesDatos(0).Servidor, DCS.BasesDatos(0).DataBase, DCS.BasesDatos(0).Usuario, DCS.BasesDatos(0).Password, DCS.BasesDatos(0).Puerto, 60))
@@ -270,8 +265,8 @@ Public Class Rutinas
                 If Repetir Then
                     If Not System.IO.File.Exists(FicheroConfiguracion) Or NuevoFichConf Then
                         Dim frmca As New frmConfiguracionAplicacion
-                        Dim DCS As New Servidor
-                        Dim dcsBD As New Servidor
+                        Dim ServidorLocal As New Servidor
+                        Dim ServidorRemoto As New Servidor
                         If datconfconexapp Is Nothing Then
                             frmca.tbRutaDatos.Text = System.IO.Path.GetDirectoryName(FicheroConfiguracion) + "\datos\"
                             frmca.tbRutaTemporales.Text = System.IO.Path.GetDirectoryName(FicheroConfiguracion) + "\tmp\"
@@ -304,21 +299,20 @@ Public Class Rutinas
                         datconfconexapp = New DatosConfiguracionAplicacion
                         datconfconexapp.ConstantesCliente = ctc
                         If Not (frmca.tbServidorLocal.Text.Trim = "") Then
-                            DCS.Localizacion = LocalizacionesEnum.Local
-                            DCS.Servidor = frmca.tbServidorLocal.Text
-                            DCS.Puerto = frmca.tbPuertoLocal.Text
-                            datconfconexapp.Servidores.Add(DCS)
+                            ServidorLocal.Localizacion = LocalizacionesEnum.Local
+                            ServidorLocal.Servidor = frmca.tbServidorLocal.Text
+                            ServidorLocal.Puerto = frmca.tbPuertoLocal.Text
+                            datconfconexapp.Servidores.Add(ServidorLocal)
                         End If
                         If Not (frmca.tbServidorRemoto.Text.Trim = "") Then
-                            dcsBD.Localizacion = LocalizacionesEnum.Remoto
-                            dcsBD.Servidor = frmca.tbServidorRemoto.Text
-                            dcsBD.Puerto = frmca.tbPuertoRemoto.Text
-                            datconfconexapp.Servidores.Add(dcsBD)
+                            ServidorRemoto.Localizacion = LocalizacionesEnum.Remoto
+                            ServidorRemoto.Servidor = frmca.tbServidorRemoto.Text
+                            ServidorRemoto.Puerto = frmca.tbPuertoRemoto.Text
+                            datconfconexapp.Servidores.Add(ServidorRemoto)
                         End If
                         HayQueSerializar = True
                     Else
-                        datconfconexapp = New DatosConfiguracionAplicacion
-                        datconfconexapp = Utilidades.DeserializaFichero(FicheroConfiguracion, datconfconexapp.GetType)
+                        datconfconexapp = Utilidades.DeserializaFichero(FicheroConfiguracion, GetType(DatosConfiguracionAplicacion))
                     End If
                 End If
 
@@ -425,8 +419,8 @@ Public Class Rutinas
                 If Repetir Then
                     If Not System.IO.File.Exists(FicheroConfiguracion) Or NuevoFichConf Then
                         Dim frmca As New frmConfiguracionAplicacion
-                        Dim DCS As New Servidor
-                        Dim dcsBD As New Servidor
+                        Dim ServidorLocal As New Servidor
+                        Dim ServidorRemoto As New Servidor
                         If datconfconexapp Is Nothing Then
                             frmca.tbRutaDatos.Text = System.IO.Path.GetDirectoryName(FicheroConfiguracion) + "\datos\"
                             frmca.tbRutaTemporales.Text = System.IO.Path.GetDirectoryName(FicheroConfiguracion) + "\tmp\"
@@ -459,21 +453,20 @@ Public Class Rutinas
                         datconfconexapp = New DatosConfiguracionAplicacion
                         datconfconexapp.ConstantesCliente = ctc
                         If Not (frmca.tbServidorLocal.Text.Trim = "") Then
-                            DCS.Localizacion = LocalizacionesEnum.Local
-                            DCS.Servidor = frmca.tbServidorLocal.Text
-                            DCS.Puerto = frmca.tbPuertoLocal.Text
-                            datconfconexapp.Servidores.Add(DCS)
+                            ServidorLocal.Localizacion = LocalizacionesEnum.Local
+                            ServidorLocal.Servidor = frmca.tbServidorLocal.Text
+                            ServidorLocal.Puerto = frmca.tbPuertoLocal.Text
+                            datconfconexapp.Servidores.Add(ServidorLocal)
                         End If
                         If Not (frmca.tbServidorRemoto.Text.Trim = "") Then
-                            dcsBD.Localizacion = LocalizacionesEnum.Remoto
-                            dcsBD.Servidor = frmca.tbServidorRemoto.Text
-                            dcsBD.Puerto = frmca.tbPuertoRemoto.Text
-                            datconfconexapp.Servidores.Add(dcsBD)
+                            ServidorRemoto.Localizacion = LocalizacionesEnum.Remoto
+                            ServidorRemoto.Servidor = frmca.tbServidorRemoto.Text
+                            ServidorRemoto.Puerto = frmca.tbPuertoRemoto.Text
+                            datconfconexapp.Servidores.Add(ServidorRemoto)
                         End If
                         HayQueSerializar = True
                     Else
-                        datconfconexapp = New DatosConfiguracionAplicacion
-                        datconfconexapp = Utilidades.DeserializaFichero(FicheroConfiguracion, datconfconexapp.GetType)
+                        datconfconexapp = Utilidades.DeserializaFichero(FicheroConfiguracion, GetType(DatosConfiguracionAplicacion))
                     End If
                 End If
 
