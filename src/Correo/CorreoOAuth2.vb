@@ -34,7 +34,7 @@ Public Class CorreoOAuth2
             End If
             ' On the listed development and test machines only the To list is replaced, so CC and
             ' BCC addresses still receive the message.
-            If System.Environment.MachineName = "DEVWS01" OrElse System.Environment.MachineName.ToUpper() = "TESTWS81".ToUpper OrElse System.Environment.MachineName.ToUpper() = "TESTWS10".ToUpper Then
+            If System.Environment.MachineName = "DEVWS01" OrElse System.Environment.MachineName.ToUpper() = "TESTWS81" OrElse System.Environment.MachineName.ToUpper() = "TESTWS10" Then
                 Destinatario = "pruebas@correo.example"
             End If
             ' If there is no To address, the CC addresses become the To list so the message still

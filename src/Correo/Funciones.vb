@@ -57,7 +57,7 @@ Namespace norbeno.Correo
 					NombreRemitente = Remitente
 				End If
 
-				If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81".ToUpper()) OrElse (Environment.MachineName.ToUpper() = "INTI10".ToUpper()) Then
+				If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81") OrElse (Environment.MachineName.ToUpper() = "INTI10") Then
 					Destinatario = "pruebas@correo-pruebas.example"
 				End If
 				Asunto = Asunto.Replace(Environment.NewLine, " ")
@@ -143,7 +143,7 @@ Namespace norbeno.Correo
 					NombreRemitente = Remitente
 				End If
 
-				If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81".ToUpper()) OrElse (Environment.MachineName.ToUpper() = "INTI10".ToUpper()) Then
+				If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81") OrElse (Environment.MachineName.ToUpper() = "INTI10") Then
 					Destinatario = "pruebas@correo-pruebas.example"
 				End If
 				If Destinatario.NothingAVacio = "" And CC.NothingAVacio <> "" Then
@@ -159,12 +159,11 @@ Namespace norbeno.Correo
 				mensaje.Subject = Asunto
 				mensaje.Body = Cuerpo
 				mensaje.From = New MailAddress(Remitente, NombreRemitente)
-				Dim Destinatarios() As String = Nothing
-				Destinatarios = Destinatario.Split(";")
+				Dim Destinatarios() As String = Destinatario.Split(";")
 
 				For Each d As String In Destinatarios
 					d = d.Trim()
-					If d.Trim <> "" Then
+					If d <> "" Then
 						mensaje.To.Add(New MailAddress(d, d, System.Text.Encoding.UTF8))
 					End If
 				Next
@@ -247,13 +246,12 @@ Namespace norbeno.Correo
                     NombreRemitente = Remitente
                 End If
 
-                If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81".ToUpper()) OrElse (Environment.MachineName.ToUpper() = "INTI10".ToUpper()) Then
+                If Environment.MachineName = "WIN81PDEQUIPO" Or (Environment.MachineName.ToUpper() = "INTI81") OrElse (Environment.MachineName.ToUpper() = "INTI10") Then
                     Destinatario = "pruebas@correo-pruebas.example"
                 End If
                 Asunto = Asunto.Replace(Environment.NewLine, " ")
 
                 Dim mensaje As New MailMessage
-                mensaje = New MailMessage
                 mensaje.Body = Cuerpo
                 mensaje.Subject = Asunto
                 Dim listadestinatarios() As String = Destinatario.Split(";")
@@ -590,9 +588,7 @@ Namespace norbeno.Correo
                         If FicherosAdjuntos(i).Ruta <> "" Then
                             If System.IO.File.Exists(FicherosAdjuntos(i).Ruta) Then
                                 A = New Attachment(FicherosAdjuntos(i).Ruta)
-                                Dim ficherocont As System.Net.Mime.ContentDisposition
-                                ficherocont = A.ContentDisposition
-                                ficherocont.FileName = FicherosAdjuntos(i).NombreFichero
+                                A.ContentDisposition.FileName = FicherosAdjuntos(i).NombreFichero
 
                                 mensaje.Attachments.Add(A)
                             End If
@@ -600,9 +596,7 @@ Namespace norbeno.Correo
                             If FicherosAdjuntos(i).Fichero IsNot Nothing AndAlso FicherosAdjuntos(i).Fichero.Length > 0 Then
                                 Dim ms = New System.IO.MemoryStream(FicherosAdjuntos(i).Fichero)
                                 A = New Attachment(ms, FicherosAdjuntos(i).NombreFichero)
-                                Dim ficherocont As System.Net.Mime.ContentDisposition
-                                ficherocont = A.ContentDisposition
-                                ficherocont.FileName = FicherosAdjuntos(i).NombreFichero
+                                A.ContentDisposition.FileName = FicherosAdjuntos(i).NombreFichero
 
 
                                 mensaje.Attachments.Add(A)
