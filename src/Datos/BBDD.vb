@@ -29,8 +29,7 @@ Public Class BBDD
             .Tipo = tipo
         End With
         'convertir a JSON
-        Dim strBD As String = JsonSerializer.Serialize(BD, New JsonSerializerOptions() With {.IncludeFields = True})
-        Return strBD
+        Return JsonSerializer.Serialize(BD, New JsonSerializerOptions() With {.IncludeFields = True})
     End Function
 
     Public Property Tipo As Enumeraciones.TipoBD

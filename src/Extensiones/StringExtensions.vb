@@ -193,9 +193,9 @@ Namespace norbeno.Extensiones
                 Dim iDecimales As Integer = Cadena.Split(".")(1).PadRight(2, "0").Substring(0, 2)
                 ' Hundredths of an hour to minutes: 50 gives 30, 33 gives 19.8, rounded to 20. The
                 ' largest input, 99, gives 59.4, so the result stays within 0 to 59.
-                Dim dtSexagesimal As Double = Math.Min(59, Math.Round(iDecimales * 60 / 100, 0, MidpointRounding.AwayFromZero))
+                Dim Minutos As Double = Math.Min(59, Math.Round(iDecimales * 60 / 100, 0, MidpointRounding.AwayFromZero))
                 ' Hours are padded to two digits but not limited: "27.25" gives "27:15".
-                Return Cadena.Split(".")(0).PadLeft(2, "0") & ":" & dtSexagesimal.ToString.PadLeft(2, "0")
+                Return Cadena.Split(".")(0).PadLeft(2, "0") & ":" & Minutos.ToString.PadLeft(2, "0")
             Else
                 Return Cadena.PadLeft(2, "0") & ":00"
             End If
@@ -762,7 +762,7 @@ Namespace norbeno.Extensiones
                         If Mes > 0 Then
                             Resultado = New DateTime(NumeroAño, Mes, Integer.Parse(Partes(2)))
                         Else
-                            Resultado = New DateTime(NumeroAño, Integer.Parse(Partes(1).ToString), Integer.Parse(Partes(2)))
+                            Resultado = New DateTime(NumeroAño, Integer.Parse(Partes(1)), Integer.Parse(Partes(2)))
                         End If
                     Else                          ' Si es DD-MM-YY ó DD-MM-YYYY
                         ' The year is cut to four characters, so text after it is ignored:
@@ -774,7 +774,7 @@ Namespace norbeno.Extensiones
                         If Mes > 0 Then
                             Resultado = New DateTime(NumeroAño, Mes, Integer.Parse(Partes(0)))
                         Else
-                            Resultado = New DateTime(NumeroAño, Integer.Parse(Partes(1).ToString), Integer.Parse(Partes(0)))
+                            Resultado = New DateTime(NumeroAño, Integer.Parse(Partes(1)), Integer.Parse(Partes(0)))
                         End If
                     End If
                 End If
